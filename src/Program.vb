@@ -7,7 +7,7 @@ Friend NotInheritable Class Program
     ''' The main entry point for the application.
     ''' </summary>
     <STAThread()> _
-    Private Shared Sub Main()
+    Shared Sub Main()
         System.Windows.Forms.Application.EnableVisualStyles()
         ' This must run before any window is created.
         System.Windows.Forms.Application.SetCompatibleTextRenderingDefault(False)
