@@ -342,7 +342,7 @@ Public Partial Class FormMain
         Dim player As MciPlayer = Nothing
         player = New MciPlayer()
         ' Each line is one MCI command. Blank lines are dropped.
-        Dim splitter() As String = Me.txtCurrentCommand.Text.Split(New String() {vbCrLf}, StringSplitOptions.RemoveEmptyEntries)
+        Dim splitter() As String = Me.txtCurrentCommand.Text.Split(New String() {vbCrLf, vbLf}, StringSplitOptions.RemoveEmptyEntries)
         For Each cmd As String In splitter
             ' lblStatus keeps the reply of the last command. lblMedia_MouseDoubleClick reads it
             ' after calling this handler.
