@@ -173,8 +173,8 @@ Public Class FormDisplay
             Dim fileName = Date.Now.ToString("yyyyMMddhhmmss")
             Try
                 img = sc.CaptureWindow(Me.Handle)
-                img.Save(Application.StartupPath & "\" & _
-                  fileName & "_" & _nextnum & ".jpg", System.Drawing.Imaging.ImageFormat.Jpeg)
+                img.Save(IO.Path.Combine(Application.StartupPath, _
+                  fileName & "_" & _nextnum & ".jpg"), System.Drawing.Imaging.ImageFormat.Jpeg)
                 MessageBox.Show("Capture to " & fileName & "_" & _nextnum & _
                                 ".jpg from window handle " & _
                                 Me.Handle.ToString())
