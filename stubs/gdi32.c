@@ -32,10 +32,8 @@ static struct bitmap **find(void *image)
 
 void *CreateCompatibleDC(struct dc *hdc)
 {
-    struct dc *dc = calloc(1, sizeof *dc);
-    if (hdc)
-        dc->display = hdc->display;
-    return dc;
+    (void)hdc;
+    return calloc(1, sizeof(struct dc));
 }
 
 int DeleteDC(struct dc *dc)
