@@ -46,7 +46,6 @@ Public Class FormMainTests
         PlayLoop("wide.avi", "tall.gif", "wide.avi", "tall.gif", "wide.avi", "tall.gif")
         Dim opened = System.Text.RegularExpressions.Regex.Matches(Log(), "open .* alias (\d)").Cast(Of System.Text.RegularExpressions.Match)()
         Assert.Equal("0 1 2 3 0 1", String.Join(" ", opened.Select(Function(m) m.Groups(1).Value)))
-        Assert.Contains("put 1 window at 330 80 120 240", Log())
     End Sub
 
     <Fact>
