@@ -87,7 +87,7 @@ void *GetWindowDC(void *hwnd)
     struct dc *dc;
     int rect[4];
     long extents[4];
-    if (!open_display() || !geometry(hwnd, rect, extents))
+    if (!geometry(hwnd, rect, extents))
         return NULL;
     dc = calloc(1, sizeof *dc);
     dc->display = display;
