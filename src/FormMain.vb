@@ -285,9 +285,9 @@ Public Partial Class FormMain
         mcistring = "close " & _index
         player.mciSendString(mcistring)
         LogPcommand(mcistring)
-        ' Opens the file with the mpegvideo device as a child window of panel1, using the slot
-        ' number as the alias.
-        mcistring = "open mpegvideo!""" & txtfilepath & """ alias " & _index & " parent " & panel1.Handle.ToString() & " style child"
+        ' Opens the file, found under the startup folder, with the mpegvideo device as a child
+        ' window of panel1, using the slot number as the alias.
+        mcistring = "open mpegvideo!""" & Path.Combine(Application.StartupPath, txtfilepath) & """ alias " & _index & " parent " & panel1.Handle.ToString() & " style child"
         player.mciSendString(mcistring)
         LogPcommand(mcistring)
 

@@ -33,7 +33,13 @@ Public Class FormMainTests
         Find(Of Button)("btnPlayLoop").PerformClick()
         Assert.Equal("", Log())
 
-        PlayLoop("wide.avi")
+        ' Started from another working folder, as from a shortcut.
+        Directory.SetCurrentDirectory(Path.GetTempPath())
+        Try
+            PlayLoop("wide.avi")
+        Finally
+            Directory.SetCurrentDirectory(Application.StartupPath)
+        End Try
         Assert.Equal("Alias:0, Length:2000 ms or frames " & vbCrLf & Path.Combine("clips", "wide.avi"), Field(Of Label())("lblMedia")(0).Text)
         Assert.Contains("put 0 window at 10 80 300 225" & vbCrLf & "play 0 repeat", Log())
         Assert.Equal("playing", player.mciSendString("status 0 mode"))
