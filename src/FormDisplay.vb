@@ -175,6 +175,7 @@ Public Class FormDisplay
                 img = sc.CaptureWindow(Me.Handle)
                 img.Save(IO.Path.Combine(Application.StartupPath, _
                   fileName & "_" & _nextnum & ".jpg"), System.Drawing.Imaging.ImageFormat.Jpeg)
+                img.Dispose()
                 MessageBox.Show("Capture to " & fileName & "_" & _nextnum & _
                                 ".jpg from window handle " & _
                                 Me.Handle.ToString())

@@ -201,14 +201,16 @@ Public Class ScreenCapture
 
 
     Public Sub CaptureWindowToFile(ByVal handle As IntPtr, ByVal filename As String, ByVal format As ImageFormat)
-        Dim capturedImage As Image = CaptureWindow(handle)
-        capturedImage.Save(filename, format)
+        Using capturedImage As Image = CaptureWindow(handle)
+            capturedImage.Save(filename, format)
+        End Using
     End Sub
 
 
     Public Sub CaptureScreenToFile(ByVal filename As String, ByVal format As ImageFormat)
-        Dim capturedImage As Image = CaptureScreen()
-        capturedImage.Save(filename, format)
+        Using capturedImage As Image = CaptureScreen()
+            capturedImage.Save(filename, format)
+        End Using
     End Sub
 
 End Class
