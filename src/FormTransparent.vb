@@ -21,26 +21,30 @@ Public Class FormTransparent
         Dim g As Graphics = e.Graphics
         ' Same colour as TransparencyKey, so everything except the text and logo shows the display
         ' window beneath.
-        g.FillRectangle(New SolidBrush(Color.FromArgb(255, 255, 254)), New Rectangle(0, 0, Width, Height))
+        Using brush As New SolidBrush(Color.FromArgb(255, 255, 254))
+            g.FillRectangle(brush, New Rectangle(0, 0, Width, Height))
+        End Using
 
         Dim rect As Rectangle = ScreenCapture.GetClientRect(Me.Handle)
 
         '### Status
         if statusText <> "" then 
-            Dim s As New StringFormat()
-            s.LineAlignment = StringAlignment.Center
-            s.Alignment = StringAlignment.Far
-            e.Graphics.DrawString(Me.statusText, New Font("Courier", 10), Brushes.Yellow, New RectangleF(0, 0, rect.Width, 20), s)
+            Using s As New StringFormat(), textFont As New Font("Courier", 10)
+                s.LineAlignment = StringAlignment.Center
+                s.Alignment = StringAlignment.Far
+                e.Graphics.DrawString(Me.statusText, textFont, Brushes.Yellow, New RectangleF(0, 0, rect.Width, 20), s)
+            End Using
         End If
 
         '### Subtile
         if subtitleText <> "" then
-            Dim s2 As New StringFormat()
-            s2.LineAlignment = StringAlignment.Center
-            s2.Alignment = StringAlignment.Center
-            ' A 40-pixel band whose top is 50 pixels above the client bottom, leaving 10 pixels
-            ' clear below it.
-            e.Graphics.DrawString(Me.subtitleText, New Font("Courier", 10), Brushes.Yellow, New RectangleF(0, rect.Height - 50, rect.Width, 40), s2)
+            Using s2 As New StringFormat(), textFont As New Font("Courier", 10)
+                s2.LineAlignment = StringAlignment.Center
+                s2.Alignment = StringAlignment.Center
+                ' A 40-pixel band whose top is 50 pixels above the client bottom, leaving 10 pixels
+                ' clear below it.
+                e.Graphics.DrawString(Me.subtitleText, textFont, Brushes.Yellow, New RectangleF(0, rect.Height - 50, rect.Width, 40), s2)
+            End Using
         End If
 
         '### Logo
