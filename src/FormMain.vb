@@ -152,6 +152,10 @@ Public Partial Class FormMain
         Dim y = CType(sender, Button).Top
         Dim close_alias = ((y \ 320) * 2) + (x \ 320)
 
+        ' A popped-out video goes back into its cell first, so its display window closes too.
+        If frmDisplay(close_alias) IsNot Nothing Then
+            lblMedia_MouseDoubleClick(lblMedia(close_alias), Nothing)
+        End If
         Dim mciString As String
         mciString = "close " & close_alias
         Dim player = New MciPlayer()
@@ -434,6 +438,8 @@ Public Partial Class FormMain
             btnSendString_Click(Nothing, Nothing)
 
             Me.frmDisplay(index).Hide()
+            Me.frmDisplay(index).fTp.Dispose()
+            Me.frmDisplay(index).Dispose()
             Me.frmDisplay(index) = Nothing
             CType(sender, Label).Tag = Nothing
         End If
