@@ -298,13 +298,13 @@ Public Class FormDisplay
                     fTp.FormBorderStyle = System.Windows.Forms.FormBorderStyle.None
                     fTp.WindowState = FormWindowState.Maximized
                     ' This increments the same shared counter used for screenshot names, so each
-                    ' F11 press skips a capture number. Math.Max returns the incremented value.
-                    Debug.WriteLine(" F11 pressed " & Math.Max(Threading.Interlocked.Increment(_nextnum), _nextnum - 1))
+                    ' F11 press skips a capture number.
+                    Debug.WriteLine(" F11 pressed " & Threading.Interlocked.Increment(_nextnum))
                 Else
                     Me.WindowState = FormWindowState.Normal
                     fTp.FormBorderStyle = System.Windows.Forms.FormBorderStyle.Sizable
                     fTp.WindowState = FormWindowState.Normal
-                    Debug.WriteLine(" F11 pressed " & Math.Max(Threading.Interlocked.Increment(_nextnum), _nextnum - 1))
+                    Debug.WriteLine(" F11 pressed " & Threading.Interlocked.Increment(_nextnum))
                 End If
                 ' The flag flips once per F11 press and starts False, matching the Normal state.
                 _isfullscreen = Not _isfullscreen

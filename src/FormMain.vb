@@ -529,6 +529,6 @@ Public Partial Class FormMain
     End Sub
 
     Private Sub panel1_MouseDown(ByVal sender As System.Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles panel1.MouseDown
-        Debug.Write("md " + CType(Math.Max(System.Threading.Interlocked.Increment(_nextnum), (_nextnum - 1)), String))
+        Debug.Write("md " & System.Threading.Interlocked.Increment(_nextnum))
     End Sub
 End Class

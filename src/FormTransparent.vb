@@ -78,7 +78,7 @@ Public Class FormTransparent
 
         If _frmdisplay IsNot Nothing Then
 
-            System.Diagnostics.Debug.WriteLine("fTp resize " & System.Math.Max(System.Threading.Interlocked.Increment(_nextnum), _nextnum - 1))
+            System.Diagnostics.Debug.WriteLine("fTp resize " & System.Threading.Interlocked.Increment(_nextnum))
 
             Dim rect As Rectangle = ScreenCapture.GetClientRect(Me.Handle)
 
