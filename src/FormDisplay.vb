@@ -207,7 +207,7 @@ Public Class FormDisplay
         If _alias < 0 Then
             Exit Sub
         End If
-        Dim newPen As New MciPlayer
+        Dim player As New MciPlayer
         Dim requestString As String = ""
         ' With no border, Width and Height match the client area, so the video fills the whole
         ' form.
@@ -221,7 +221,7 @@ Public Class FormDisplay
                 Me.Width - 4 & " " &
                 Me.Height - 30
         End If
-        newPen.mciSendString((requestString))
+        player.mciSendString(requestString)
     End Sub
 
     Private Sub FormDisplay_Paint(sender As Object, e As System.Windows.Forms.PaintEventArgs) Handles MyBase.Paint

@@ -185,8 +185,8 @@ Public Partial Class FormMain
         If Not CType(sender, Button).Tag Is Nothing Then
             Dim extraCommands As String = ""
 
-            Dim senderTageTostring = CType(sender, Button).Tag.ToString()
-            If senderTageTostring = "play" Then
+            Dim senderTagToString = CType(sender, Button).Tag.ToString()
+            If senderTagToString = "play" Then
                 ' Adds repeat so the video keeps looping, as it did when first opened.
                 extraCommands = "repeat"
             End If
@@ -413,10 +413,10 @@ Public Partial Class FormMain
 
             Dim splitter() As String = src.Split(" "c)
 
-            Dim splitter2() As String = CType(sender, Label).Text.Split(New String() {vbCrLf}, StringSplitOptions.RemoveEmptyEntries)
+            Dim labelLines() As String = CType(sender, Label).Text.Split(New String() {vbCrLf}, StringSplitOptions.RemoveEmptyEntries)
 
             ' The second line of the label text is the file path set by btnPlayLoop.
-            Me.frmDisplay(index).Text = splitter2(1)
+            Me.frmDisplay(index).Text = labelLines(1)
 
             ' Sizes the window to the video's source width and height.
             Me.frmDisplay(index).Width = Integer.Parse(splitter(2))

@@ -116,7 +116,7 @@ Public Class ScreenCapture
     ''' screen (100,50) with client origin at (108,81) gives X=8, Y=31.
     ''' </summary>
     Public Shared Function GetClientRect(ByVal handle As IntPtr) As Rectangle
-        Dim hDesktopDC As IntPtr = User32.GetWindowDC(handle)
+        Dim hWindowDC As IntPtr = User32.GetWindowDC(handle)
 
         Dim windowRect As New User32.RECT
         Dim clientRect As New User32.RECT
@@ -130,18 +130,18 @@ Public Class ScreenCapture
         User32.ClientToScreen(handle, clientOrigin) 'converts client coordinates 
         'of a specified point to screen coordinates 
 
-        Dim x As New User32.POINT 'new x,y (origin upper corner window, but including the border)
-        x.X = clientOrigin.X - windowRect.left
-        x.Y = clientOrigin.Y - windowRect.top
+        Dim clientOffset As New User32.POINT 'new x,y (origin upper corner window, but including the border)
+        clientOffset.X = clientOrigin.X - windowRect.left
+        clientOffset.Y = clientOrigin.Y - windowRect.top
 
         Dim w, h As Integer
         ' Win32 client rectangles start at (0,0), so right and bottom are the width and height.
         w = clientRect.right - clientRect.left
         h = clientRect.bottom - clientRect.top
 
-        User32.ReleaseDC(handle, hDesktopDC)
+        User32.ReleaseDC(handle, hWindowDC)
 
-        GetClientRect = New Rectangle(x.X, x.Y, w, h)
+        GetClientRect = New Rectangle(clientOffset.X, clientOffset.Y, w, h)
 
     End Function
 
@@ -154,7 +154,7 @@ Public Class ScreenCapture
 
     ''' <summary>
     ''' Copies only the client area. The window DC starts at the outer corner, so the blit reads
-    ''' from offset x to skip the frame.
+    ''' from clientOffset to skip the frame.
     ''' </summary>
     Public Function CaptureWindow(ByVal handle As IntPtr) As Image
 
@@ -172,9 +172,9 @@ Public Class ScreenCapture
         'of a specified point to screen coordinates 
 
 
-        Dim x As New User32.POINT 'x,y relative diff (.. from upper corner window, incl. the border)
-        x.X = clientOrigin.X - windowRect.left
-        x.Y = clientOrigin.Y - windowRect.top
+        Dim clientOffset As New User32.POINT 'x,y relative diff (.. from upper corner window, incl. the border)
+        clientOffset.X = clientOrigin.X - windowRect.left
+        clientOffset.Y = clientOrigin.Y - windowRect.top
 
         Dim w, h As Integer
         w = clientRect.right - clientRect.left
@@ -185,7 +185,7 @@ Public Class ScreenCapture
         Dim hCaptureDC As IntPtr = GDI32.CreateCompatibleDC(hWindowDC)
         Dim hCaptureBitmap As IntPtr = GDI32.CreateCompatibleBitmap(hWindowDC, w, h)
         Dim hOld As IntPtr = GDI32.SelectObject(hCaptureDC, hCaptureBitmap)
-        GDI32.BitBlt(hCaptureDC, 0, 0, w, h, hWindowDC, x.X, x.Y, GDI32.SRCCOPY)
+        GDI32.BitBlt(hCaptureDC, 0, 0, w, h, hWindowDC, clientOffset.X, clientOffset.Y, GDI32.SRCCOPY)
         ' The original bitmap goes back into the DC before the DC is deleted, so the captured
         ' bitmap is no longer selected when it is converted.
         GDI32.SelectObject(hCaptureDC, hOld)
