@@ -13,7 +13,7 @@ Public Class ScreenCapture
         ''' <summary>
         ''' Raster operation that copies source pixels straight to the destination.
         ''' </summary>
-        Public Const SRCCOPY As Integer = 13369376 ' (&HCC0020)
+        Public Const SRCCOPY As Integer = &HCC0020
 
         <DllImport("gdi32.dll")> _
         Public Shared Function BitBlt(ByVal hObject As IntPtr, ByVal nXDest As Integer, ByVal nYDest As Integer, _
