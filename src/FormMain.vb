@@ -249,7 +249,6 @@ Public Partial Class FormMain
     End Sub
 
     Private Sub btnPlayLoop_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnPlayLoop.Click
-        Dim sel As Integer = Me.listBox1.SelectedIndex
         Dim mcistring As String
         Dim status As String
         Dim trimmedLen As String
@@ -283,7 +282,6 @@ Public Partial Class FormMain
             Me.subtitle(Me._index) = ""
         End If
 
-        mcistring = ""
         Dim player = New MciPlayer()
         ' Releases whatever is still open under this alias when a busy slot is reused.
         mcistring = "close " & _index
@@ -343,8 +341,7 @@ Public Partial Class FormMain
     End Sub
 
     Private Sub btnSendString_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnSendString.Click
-        Dim player As MciPlayer = Nothing
-        player = New MciPlayer()
+        Dim player As New MciPlayer()
         ' Each line is one MCI command. Blank lines are dropped.
         Dim splitter() As String = Me.txtCurrentCommand.Text.Split(New String() {vbCrLf, vbLf}, StringSplitOptions.RemoveEmptyEntries)
         For Each cmd As String In splitter
@@ -480,7 +477,6 @@ Public Partial Class FormMain
                     Me.trkMedia(index).Value = pcentInt
                     Me.trkMedia(index).Refresh()
 
-                    subtitle = ""
                     subtitle = Me.GetSubTitleText(index, postInt)
                     If Me.frmDisplay(index) IsNot Nothing Then
                         If Me.frmDisplay(index).fTp IsNot Nothing Then
