@@ -167,15 +167,12 @@ Public Class FormDisplay
         Debug.Write("mouseup ")
         If (e.Button = Windows.Forms.MouseButtons.Right) Then
             Dim sc As New ScreenCapture
-            Dim img As Image
             ' "hh" is the 12-hour hour. The _nextnum suffix keeps file names apart when the
             ' timestamp repeats.
             Dim fileName = Date.Now.ToString("yyyyMMddhhmmss")
             Try
-                img = sc.CaptureWindow(Me.Handle)
-                img.Save(IO.Path.Combine(Application.StartupPath, _
+                sc.CaptureWindowToFile(Me.Handle, IO.Path.Combine(Application.StartupPath, _
                   fileName & "_" & _nextnum & ".jpg"), System.Drawing.Imaging.ImageFormat.Jpeg)
-                img.Dispose()
                 MessageBox.Show("Capture to " & fileName & "_" & _nextnum & _
                                 ".jpg from window handle " & _
                                 Me.Handle.ToString())
